@@ -16,7 +16,7 @@ Public Class Login
 #Region "VAr"
     Private regKey As RegistryKey = Registry.CurrentUser.OpenSubKey(My.Resources.Registry, True)
     Private Folder As New IO.DirectoryInfo(Environment.GetEnvironmentVariable(My.Resources.Folder))
-    Private WithEvents Adapter As SELDATO.Devices.BRP
+    Private WithEvents Adapter As Devices.BRP
     Dim DataBase As String
     Dim DBPassword As String
     Dim cmd As New SqlCeCommand
