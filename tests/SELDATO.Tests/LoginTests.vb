@@ -1,17 +1,16 @@
-Imports System.IO
 Imports Res = SELDATO.My.Resources.Resources
 
 Public Class LoginTests
     <Fact>
     Public Sub StartOpensTheLoginWindow()
         CleanStart()
-        Dim program As String = Path.Combine(Path.GetDirectoryName(GetType(Login).Assembly.Location), "SELDATO.exe")
-        Using started As Process = Process.Start(New ProcessStartInfo("mono", """" & program & """") With {.UseShellExecute = False})
+        Using started As Process = Process.Start(New ProcessStartInfo("mono", """" & GetType(Login).Assembly.Location & """") With {.UseShellExecute = False})
             Try
                 Dim windows As String = ""
                 WaitFor(Function()
-                            Dim xwininfo As Process = Process.Start(New ProcessStartInfo("xwininfo", "-root -tree") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-                            windows = xwininfo.StandardOutput.ReadToEnd()
+                            Using xwininfo As Process = Process.Start(New ProcessStartInfo("xwininfo", "-root -tree") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+                                windows = xwininfo.StandardOutput.ReadToEnd()
+                            End Using
                             Return windows.Contains("""SELDATO""") AndAlso windows.Contains("""Update""")
                         End Function)
                 Assert.Contains("""SELDATO""", windows)
