@@ -6,9 +6,11 @@ cd "$(dirname "$0")/.."
 dotnet build tests/SELDATO.Tests -nologo -v q
 runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 tmp="$(mktemp -d)"
-# Xvfb picks a free display and writes its number once it takes connections. It is waited for at
-# the end, so that a run right after this one doesn't meet it still closing the same display.
-Xvfb -displayfd 3 -screen 0 1024x768x24 3>"$tmp/display" 2>"$tmp/xvfb.log" &
+# Xvfb picks a free display and writes its number once it takes connections; -noreset keeps it from
+# resetting when its last client leaves, which would hang up on Windows Forms' second connection. It
+# is waited for at the end, so that a run right after this one doesn't meet it still closing the
+# same display.
+Xvfb -displayfd 3 -noreset -screen 0 1024x768x24 3>"$tmp/display" 2>"$tmp/xvfb.log" &
 xvfb=$!
 trap 'kill $xvfb; wait $xvfb; rm -rf "$tmp"' EXIT
 for _ in $(seq 100); do [ -s "$tmp/display" ] && break; sleep 0.1; done
