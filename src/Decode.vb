@@ -34,7 +34,7 @@ Public Class Decode
         If input Is Nothing Then Return ""
 
         str = ""
-        For cont As UInteger = Start To Start + Lenght - 1
+        For cont As Integer = Start To Start + Lenght - 1
             ' Nibbles 10 to 15 add &H37 to reach "A" to "F", so &H3F gives "3F".
             If ((input(cont) >> 4) Or &H30) < &H3A Then str = str + Chr((input(cont) >> 4) Or &H30) Else str = str + Chr((input(cont) >> 4) + &H37)
             If ((input(cont) And &HF) Or &H30) < &H3A Then str = str + Chr((input(cont) And &HF) Or &H30) Else str = str + Chr(((input(cont) And &HF)) + &H37)
@@ -83,7 +83,7 @@ Public Class Decode
 
     Friend Function FromText(ByVal str As String, ByVal Len As UInteger) As Byte()
         Dim tmp() As Byte
-        Dim cont As UInteger
+        Dim cont As Integer
 
         ReDim tmp(0 To Len - 1)
 
@@ -119,10 +119,10 @@ Public Class Decode
     Friend Function TestHex(ByVal str As String) As Boolean
         Dim code As Integer
 
-        For cont As UInteger = 0 To str.Length - 1
+        For cont As Integer = 0 To str.Length - 1
             code = Asc(str(cont))
             ' True means a character is outside 0-9 and A-F, and lowercase counts as invalid.
-            If code < &H30 Or code > &H46 Or code = &H40 Then Return True
+            If code < &H30 Or code > &H46 Or (code > &H39 And code < &H41) Then Return True
         Next
         Return False
     End Function
@@ -130,7 +130,7 @@ Public Class Decode
     Friend Function IntToBytes(ByVal Int As Integer) As Byte()
         Dim tmp(3) As Byte
 
-        tmp(0) = (Int And &HFF000000) >> 24
+        tmp(0) = (Int >> 24) And &HFF
         tmp(1) = (Int And &HFF0000) >> 16
         tmp(2) = (Int And &HFF00) >> 8
         tmp(3) = (Int And &HFF)
