@@ -125,8 +125,9 @@ Friend Class MPI
 #Region "Procedures for Bus"
     Public Overrides Sub Open()
         If SelectDevice() Then Throw New ApplicationException("No Find Device")
-        InitSocket()
+        If InitSocket() Then Throw New ApplicationException("No Open Socket")
         mState = True
+        Interlocked.Exchange(mMustQuit, 0)
 
         rxThread = New Thread(New ThreadStart(AddressOf ReceiveThreadFunc))
         rxThread.Start()
@@ -162,6 +163,7 @@ Friend Class MPI
         DisposeVciObject(mCanChn)
         DisposeVciObject(mCanCtl)
         DisposeVciObject(mDevice)
+        DisposeVciObject(mRxEvent)
     End Sub
     ''' <summary>
     ''' Because obj is ByVal, the caller's field keeps its reference after disposal.
@@ -252,7 +254,6 @@ Again:  If data.Length > 6 Then
             Loop While indexIn <= data.Length - 1
 
 ReadData_Wait:
-            repeat = 3
             If Not ReadCAN() Then
                 repeat -= 1
                 If repeat = 0 Then
@@ -357,7 +358,6 @@ ReadData:
             Exit Function
         End If
         mErrorCAN = CanError.OK
-        mBusy = False
         ' Each consecutive frame adds six bytes from bytes 2..7, and the sequence number in byte 1
         ' is not checked. Continuing the 18-byte example: 3 + 6 + 6 + 3 bytes over three
         ' consecutive frames.
@@ -365,6 +365,7 @@ ReadData:
             returnData(indexin) = mMessage.Data(i)
             indexin += 1
             If indexin = LenOut Then
+                mBusy = False
                 Return returnData
             End If
         Next
@@ -382,8 +383,8 @@ ReadData:
             End If
             System.Windows.Forms.Application.DoEvents()
             Thread.Sleep(10)
-            mBusy = False
         Next
+        mBusy = False
         Return False
     End Function
 #End Region
@@ -535,7 +536,7 @@ Friend Class WIFI
     ''' <summary>
     ''' Sends the command with a trailing CR and collects text until the '&gt;' prompt, removing CRs
     ''' and the prompt. A failed write reconnects once and resends. Each pass waits up to 1000 × 10
-    ''' ms for data, and the function returns only after '&gt;' arrives.
+    ''' ms for data, and the function returns when '&gt;' arrives or a pass gets nothing.
     ''' </summary>
     Private Function Write(ByVal data As String) As String
         Dim Result As String = ""
@@ -545,6 +546,7 @@ Friend Class WIFI
         Try
             OBDStream.Write(buffer, 0, buffer.Length)
         Catch ex As Exception
+            If OBDsrv IsNot Nothing Then OBDsrv.Close()
             OBDsrv = New TcpClient
             OBDsrv.Connect(IPAddress.Parse(mSocket), 35000)
             OBDStream = OBDsrv.GetStream
@@ -557,11 +559,12 @@ Agian:  Dim tryread As Integer = 1000
             System.Windows.Forms.Application.DoEvents()
             tryread -= 1
         End While
+        If tryread = 0 Then Return Result
 
         Dim Length As Integer = OBDsrv.Available
         Array.Resize(bytesize, Length)
-        OBDStream.Read(bytesize, 0, Length)
-        Result &= System.Text.ASCIIEncoding.ASCII.GetString(bytesize).Replace(vbCr, "")
+        Length = OBDStream.Read(bytesize, 0, Length)
+        Result &= System.Text.ASCIIEncoding.ASCII.GetString(bytesize, 0, Length).Replace(vbCr, "")
         If Not Result.Contains(">") Then GoTo Agian
         Result = Result.Replace(">", "")
         Return Result
@@ -646,7 +649,7 @@ Again:  If data.Length > 6 Then
             OBDstr = Write(BitConverter.ToString(OutData).Replace("-", ""))
             If OBDstr.Length < 16 Then
                 repeat -= 1
-                If repeat = 0 Then Return Nothing
+                If repeat = 0 Then mBusy = False : Return Nothing
                 GoTo Again
             End If
             OBDstr = ""
@@ -829,7 +832,7 @@ ReadData:
     End Property
     Public Overrides Property Filter() As UInteger  ' message filter (Property/UInteger)
         Get
-            Dim temp() As Byte = Decode.TextToByte(mFilter)
+            Dim temp() As Byte = Decode.TextToByte(mFilter.PadLeft(4, "0"c))
             Dim var As UInteger = temp(0) * 256 + temp(1)
             Return var
         End Get
@@ -841,7 +844,7 @@ ReadData:
     End Property
     Public Overrides Property Mask() As UInteger    ' message mask (Property/UInteger)
         Get
-            Dim temp() As Byte = Decode.TextToByte(mMask)
+            Dim temp() As Byte = Decode.TextToByte(mMask.PadLeft(4, "0"c))
             Dim var As UInteger = temp(0) * 256 + temp(1)
             Return var
         End Get
@@ -878,7 +881,7 @@ ReadData:
     End Property
     Public Overrides Property Receiver() As UInteger ' message reciever (Property/UInteger)
         Get
-            Dim temp() As Byte = Decode.TextToByte(mReceiver)
+            Dim temp() As Byte = Decode.TextToByte(mReceiver.PadLeft(4, "0"c))
             Dim var As UInteger = temp(0) * 256 + temp(1)
             Return var
         End Get
@@ -888,7 +891,7 @@ ReadData:
     End Property
     Public Overrides Property Tester() As UInteger ' message tester (Property/UInteger)
         Get
-            Dim temp() As Byte = Decode.TextToByte(mTester)
+            Dim temp() As Byte = Decode.TextToByte(mTester.PadLeft(4, "0"c))
             Dim var As UInteger = temp(0) * 256 + temp(1)
             Return var
         End Get

@@ -1,5 +1,7 @@
 Imports System.Drawing
 Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
 Imports Microsoft.Win32
 Imports Res = SELDATO.My.Resources.Resources
 
@@ -43,8 +45,13 @@ Public Class OfflineTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub OfflineWithoutAnswerKeepsLogin()
+    ''' <summary>
+    ''' No Wi-Fi adapter at all, or one that takes the connection and never answers.
+    ''' </summary>
+    <Theory, InlineData(False), InlineData(True)>
+    Public Sub OfflineWithoutAnswerKeepsLogin(silent As Boolean)
+        Dim listener As New TcpListener(IPAddress.Loopback, 35000)
+        If silent Then listener.Start()
         Using login As Login = LoginWithDatabase(1)
             login.btnOffline.PerformClick()
             Assert.Equal({Res.msgTestCon, " ", Res.msgNoRespond, " "}, Lines(login))
@@ -52,5 +59,13 @@ Public Class OfflineTests
             Assert.True(login.Visible)
             Assert.Empty(Application.OpenForms.OfType(Of Global.SELDATO.SELDATO)().Where(Function(f) f.Visible))
         End Using
+        listener.Stop()
+    End Sub
+
+    <Fact>
+    Public Sub IxxatOpenFailsOnALineTheInterfaceLacks()
+        Dim adapter As New Devices.MPI With {.Socket = "1"}
+        Assert.Throws(Of ApplicationException)(Sub() adapter.Open())
+        Assert.False(adapter.State)
     End Sub
 End Class
