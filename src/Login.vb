@@ -1,6 +1,7 @@
 Imports Microsoft.Win32
 Imports System.Net.Sockets
 Imports System.IO
+Imports System.Security.Cryptography
 Imports System.Data.SqlServerCe
 Imports SELDATO.Shield
 Imports SELDATO.Devices
@@ -91,6 +92,7 @@ Public Class Login
             w.Write(Temp.ToCharArray)
             tmrUpdate.Enabled = True
         Catch ex As Exception
+            Client.Close()
             AddToList(My.Resources.lstErr, 3)
             btnUpdate.Visible = True
             If btnOffline.Tag = "" Then
@@ -122,8 +124,8 @@ Public Class Login
                     Return
                 Case 1
                     regKey.SetValue(My.Resources.mUser, txtUser.Text)
-                    regKey.SetValue(My.Resources.mPass, txtPassword.Text)
-                    Dim Protect As New Protect With {.Mode = 0, .Key = My.Resources.dbKey, .SubKey = regKey.GetValue(My.Resources.mPass, My.Resources.mPass)}
+                    regKey.SetValue(My.Resources.mPass, ProtectedData.Protect(System.Text.Encoding.UTF8.GetBytes(txtPassword.Text), Nothing, DataProtectionScope.CurrentUser))
+                    Dim Protect As New Protect With {.Mode = 0, .Key = My.Resources.dbKey, .SubKey = txtPassword.Text}
                     DBPassword = Protect.OutKey
                     CreateDataBase()
                     MyCommand = 5
@@ -150,6 +152,7 @@ Public Class Login
             End Select
             tmrUpdate.Enabled = True
         Catch ex As Exception
+            CloseNetwork()
             AddToList(ex.ToString, 1)
         End Try
     End Sub
@@ -159,8 +162,9 @@ Public Class Login
         DataBase = String.Format(My.Resources.mStore, Folder.FullName, regKey.GetValue(My.Resources.mUser, ""))
         strCon = String.Format(My.Resources.strCon, DataBase, DBPassword)
         If Not File.Exists(DataBase) Then
-            Dim MyEngine As New SqlCeEngine(strCon)
-            MyEngine.CreateDatabase()
+            Using MyEngine As New SqlCeEngine(strCon)
+                MyEngine.CreateDatabase()
+            End Using
             Using MyConnection As New SqlCeConnection(strCon)
                 cmd.Connection = MyConnection
                 MyConnection.Open()
@@ -238,9 +242,9 @@ Public Class Login
             Dim Length As UInt32 = 0
             Dim Pos As UInt32 = 0
             Do Until Pos = Image.Length
-                Length = Client.Available
-                Stream.Read(Image, Pos, Length)
-                Pos += Length
+                If Client.Client.Poll(0, SelectMode.SelectRead) AndAlso Client.Available = 0 Then Throw New EndOfStreamException
+                Length = Math.Min(Client.Available, Image.Length - Pos)
+                Pos += Stream.Read(Image, Pos, Length)
                 AddToList(".", 2)
                 Application.DoEvents()
             Loop
@@ -374,7 +378,9 @@ Public Class Login
             btnOffline.Text = My.Resources.bOffline
         End If
         txtUser.Text = regKey.GetValue(My.Resources.mUser, "")
-        txtPassword.Text = regKey.GetValue(My.Resources.mPass, "")
+        Dim Pass As Object = regKey.GetValue(My.Resources.mPass, "")
+        If TypeOf Pass Is Byte() Then Pass = System.Text.Encoding.UTF8.GetString(ProtectedData.Unprotect(Pass, Nothing, DataProtectionScope.CurrentUser))
+        txtPassword.Text = Pass
         lstAdapter.SelectedIndex = regKey.GetValue(My.Resources.Adapter, 0)
         lstLanguage.SelectedIndex = regKey.GetValue(My.Resources.Lang, 0)
     End Sub

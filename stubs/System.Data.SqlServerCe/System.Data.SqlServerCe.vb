@@ -7,6 +7,7 @@ Imports System.Text
 Imports Mono.Data.Sqlite
 
 Public Class SqlCeEngine
+    Implements IDisposable
     Private ReadOnly ConnectionString As String
 
     Public Sub New(connectionString As String)
@@ -26,6 +27,12 @@ Public Class SqlCeEngine
                 cmd.ExecuteNonQuery()
             End Using
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' Each call opens and closes what it needs, so nothing is held here.
+    ''' </summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
     End Sub
 End Class
 

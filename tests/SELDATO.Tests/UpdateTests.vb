@@ -1,6 +1,8 @@
 Imports System.Data.SqlServerCe
 Imports System.Drawing
 Imports System.IO
+Imports System.Net.Sockets
+Imports Microsoft.Win32
 Imports Res = SELDATO.My.Resources.Resources
 
 Public Class UpdateTests
@@ -70,10 +72,14 @@ Public Class UpdateTests
             Assert.Collection(Downloads(login), Sub(l) Assert.Matches("^Downloading AN-1 \.+ OK$", l), Sub(l) Assert.Matches("^Downloading AN-2 \.+ OK$", l))
             Assert.Equal({"1 AN-1 3000 True File 1 5 0", "2 AN-2 10 True File 2 3 1"}, Stored(folder))
             Assert.Equal(Res.bOffline, login.btnOffline.Text)
+        End Using
+        ' The password is kept for the next start, but not as it was typed.
+        Assert.NotEqual(Password, Registry.CurrentUser.OpenSubKey(RegistryKey).GetValue(Res.mPass))
 
-            Accounts("1,9,4", "2,3,1")
+        Accounts("1,9,4", "2,3,1")
+        Using login As New Login
             Update(login)
-            Assert.Equal(2, Downloads(login).Length)
+            Assert.Empty(Downloads(login))
             Assert.Equal({"1 AN-1 3000 True File 1 9 4", "2 AN-2 10 True File 2 3 1"}, Stored(folder))
         End Using
     End Sub
@@ -108,8 +114,10 @@ Public Class UpdateTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub ChangedDatabaseEndsTheProgram()
+    ''' <summary>
+    ''' A clean start in which the user has updated once, so that the next Login knows the user.
+    ''' </summary>
+    Private Function UpdatedOnce() As String
         Dim folder As String = CleanStart()
         Accounts("1,5,0")
         Server.Start()
@@ -118,10 +126,62 @@ Public Class UpdateTests
             login.txtPassword.Text = Password
             Update(login)
         End Using
+        Return folder
+    End Function
+
+    <Fact>
+    Public Sub ChangedDatabaseEndsTheProgram()
+        Dim folder As String = UpdatedOnce()
         File.SetLastWriteTime(String.Format(Res.mStore, folder, User), Date.Now.AddMinutes(-5))
 
         Dim changed = RunChild("btnUpdate")
         Assert.Contains(Res.msgDBErr, changed.Output)
         Assert.Equal(0, changed.ExitCode)
+    End Sub
+
+    ''' <summary>
+    ''' An update server that signs the user in, offers one new flash file of 100 bytes and closes
+    ''' the connection after 10 of them.
+    ''' </summary>
+    Private Class LostConnection
+        Inherits UpdateServer.LoopbackServer
+
+        Public Sub New()
+            MyBase.New(9000)
+        End Sub
+
+        Protected Overrides Sub Talk(stream As NetworkStream)
+            Dim r As New BinaryReader(stream), w As New BinaryWriter(stream)
+            Dim files As String = "1.3,1,0,0.", fields As String = "3`AN-3`V1`V2`V3`V4`P1`P2`P3`P4`P5`P6`P7`P8`LP`100`M`T`File 3"
+            r.ReadByte()
+            r.ReadChars(r.ReadInt32())
+            w.Write(CByte(1))
+            r.ReadByte()
+            r.ReadChars(r.ReadInt32())
+            w.Write(CByte(6))
+            w.Write(files.Length)
+            w.Write(files.ToCharArray())
+            r.ReadByte()
+            r.ReadInt32()
+            w.Write(CByte(8))
+            w.Write(fields.Length)
+            w.Write(fields.ToCharArray())
+            w.Write(New Byte(9) {})
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub LostConnectionDuringADownloadEndsTheProgram()
+        UpdatedOnce()
+        Server.Stop()
+        Dim lost As New LostConnection
+        lost.Start()
+        Try
+            Dim ended = RunChild("btnUpdate")
+            Assert.Contains(Res.msgInternetErr, ended.Output)
+            Assert.Equal(0, ended.ExitCode)
+        Finally
+            lost.Stop()
+        End Try
     End Sub
 End Class
