@@ -242,9 +242,9 @@ Public Class Login
             Dim Length As UInt32 = 0
             Dim Pos As UInt32 = 0
             Do Until Pos = Image.Length
-                If Client.Client.Poll(0, SelectMode.SelectRead) AndAlso Client.Available = 0 Then Throw New EndOfStreamException
-                Length = Math.Min(Client.Available, Image.Length - Pos)
-                Pos += Stream.Read(Image, Pos, Length)
+                Length = Stream.Read(Image, Pos, Math.Max(1, Math.Min(Client.Available, Image.Length - Pos)))
+                If Length = 0 Then Throw New EndOfStreamException
+                Pos += Length
                 AddToList(".", 2)
                 Application.DoEvents()
             Loop
