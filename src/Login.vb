@@ -14,7 +14,7 @@ Public Class Login
         Public Download As Integer
     End Structure
 #End Region
-#Region "VAr"
+#Region "Var"
     Private regKey As RegistryKey = Registry.CurrentUser.OpenSubKey(My.Resources.Registry, True)
     Private Folder As New IO.DirectoryInfo(Environment.GetEnvironmentVariable(My.Resources.Folder))
     Private WithEvents Adapter As Devices.BRP
@@ -365,9 +365,9 @@ Public Class Login
     End Sub
     Private Sub GetReestrData()
         If regKey Is Nothing Then
-            regKey = Registry.CurrentUser.CreateSubKey("Software\SELDATO Flasher")
+            regKey = Registry.CurrentUser.CreateSubKey(My.Resources.Registry)
         End If
-        DataBase = String.Format(My.Resources.mStore, Folder.FullName, regKey.GetValue("User", "1"))
+        DataBase = String.Format(My.Resources.mStore, Folder.FullName, regKey.GetValue(My.Resources.mUser, "1"))
         If Not Folder.Exists Then
             Folder.Create()
         End If

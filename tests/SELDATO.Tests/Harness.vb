@@ -9,7 +9,7 @@ Imports Microsoft.Win32
 ''' and a process of its own for Login where it ends the program.
 ''' </summary>
 Module Harness
-    Friend Const RegistryKey As String = "Software\SELDATO Flasher"
+    Friend ReadOnly RegistryKey As String = Global.SELDATO.My.Resources.Registry
 
     ''' <summary>
     ''' Empties the program's registry key and points the data folder at a new one, which it returns.
