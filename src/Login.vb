@@ -35,7 +35,7 @@ Public Class Login
     Public Sub New()
         TestProc()
         InitializeComponent()
-        GetReestrData()
+        GetRegistryData()
     End Sub
 #Region "Buttons"
     Private Sub btnUpdate_Click(sender As System.Object, e As System.EventArgs) Handles btnUpdate.Click
@@ -363,7 +363,7 @@ Public Class Login
             End
         End If
     End Sub
-    Private Sub GetReestrData()
+    Private Sub GetRegistryData()
         If regKey Is Nothing Then
             regKey = Registry.CurrentUser.CreateSubKey(My.Resources.Registry)
         End If
