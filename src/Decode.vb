@@ -28,13 +28,13 @@ Public Class Decode
         Return str
     End Function
 
-    Friend Function ByteToText(ByVal input() As Byte, ByVal Start As UInteger, ByVal Lenght As UInteger) As String
+    Friend Function ByteToText(ByVal input() As Byte, ByVal Start As UInteger, ByVal Length As UInteger) As String
         Dim str As String
 
         If input Is Nothing Then Return ""
 
         str = ""
-        For cont As Integer = Start To Start + Lenght - 1
+        For cont As Integer = Start To Start + Length - 1
             ' Nibbles 10 to 15 add &H37 to reach "A" to "F", so &H3F gives "3F".
             If ((input(cont) >> 4) Or &H30) < &H3A Then str = str + Chr((input(cont) >> 4) Or &H30) Else str = str + Chr((input(cont) >> 4) + &H37)
             If ((input(cont) And &HF) Or &H30) < &H3A Then str = str + Chr((input(cont) And &HF) Or &H30) Else str = str + Chr(((input(cont) And &HF)) + &H37)
