@@ -189,13 +189,12 @@ Friend Class MPI
     End Sub
 #End Region
 
-#Region "Procedures WIFI for read write data"
+#Region "Procedures MPI for read write data"
     ' Procedure/Function for read write data to ECU
     Public Overrides Function WriteCAN(ByVal delay As UInteger, ByVal data() As Byte) As Byte()
         mBusy = True
         Dim indexIn, i As Byte
         Dim repeat As UInteger = 3
-        Dim OBDstr As String = ""
         OutData.Identifier = mTester
         OutData.FrameType = CanMsgFrameType.Data
         OutData.DataLength = 8
@@ -540,9 +539,9 @@ Friend Class WIFI
     ''' </summary>
     Private Function Write(ByVal data As String) As String
         Dim Result As String = ""
-        Dim bytesize(1) As Byte
-        Dim inData As String = data & vbCr
-        Dim buffer() As Byte = System.Text.ASCIIEncoding.ASCII.GetBytes(inData)
+        Dim received(1) As Byte
+        Dim command As String = data & vbCr
+        Dim buffer() As Byte = System.Text.ASCIIEncoding.ASCII.GetBytes(command)
         Try
             OBDStream.Write(buffer, 0, buffer.Length)
         Catch ex As Exception
@@ -553,7 +552,7 @@ Friend Class WIFI
             OBDStream.Write(buffer, 0, buffer.Length)
         End Try
         OBDStream.Flush()
-Agian:  Dim tryread As Integer = 1000
+Again:  Dim tryread As Integer = 1000
         While OBDsrv.Available = 0 And tryread <> 0
             Thread.Sleep(10)
             System.Windows.Forms.Application.DoEvents()
@@ -562,10 +561,10 @@ Agian:  Dim tryread As Integer = 1000
         If tryread = 0 Then Return Result
 
         Dim Length As Integer = OBDsrv.Available
-        Array.Resize(bytesize, Length)
-        Length = OBDStream.Read(bytesize, 0, Length)
-        Result &= System.Text.ASCIIEncoding.ASCII.GetString(bytesize, 0, Length).Replace(vbCr, "")
-        If Not Result.Contains(">") Then GoTo Agian
+        Array.Resize(received, Length)
+        Length = OBDStream.Read(received, 0, Length)
+        Result &= System.Text.ASCIIEncoding.ASCII.GetString(received, 0, Length).Replace(vbCr, "")
+        If Not Result.Contains(">") Then GoTo Again
         Result = Result.Replace(">", "")
         Return Result
     End Function
@@ -833,8 +832,7 @@ ReadData:
     Public Overrides Property Filter() As UInteger  ' message filter (Property/UInteger)
         Get
             Dim temp() As Byte = Decode.TextToByte(mFilter.PadLeft(4, "0"c))
-            Dim var As UInteger = temp(0) * 256 + temp(1)
-            Return var
+            Return temp(0) * 256 + temp(1)
         End Get
         Set(ByVal Value As UInteger)
             ' Stored as at least three upper-case hex digits, so 2016 becomes "7E0". The adapter
@@ -845,8 +843,7 @@ ReadData:
     Public Overrides Property Mask() As UInteger    ' message mask (Property/UInteger)
         Get
             Dim temp() As Byte = Decode.TextToByte(mMask.PadLeft(4, "0"c))
-            Dim var As UInteger = temp(0) * 256 + temp(1)
-            Return var
+            Return temp(0) * 256 + temp(1)
         End Get
         Set(ByVal Value As UInteger)
             mMask = String.Format("{0:X3}", Value)
@@ -882,8 +879,7 @@ ReadData:
     Public Overrides Property Receiver() As UInteger ' message reciever (Property/UInteger)
         Get
             Dim temp() As Byte = Decode.TextToByte(mReceiver.PadLeft(4, "0"c))
-            Dim var As UInteger = temp(0) * 256 + temp(1)
-            Return var
+            Return temp(0) * 256 + temp(1)
         End Get
         Set(ByVal Value As UInteger)
             mReceiver = String.Format("{0:X3}", Value)
@@ -892,8 +888,7 @@ ReadData:
     Public Overrides Property Tester() As UInteger ' message tester (Property/UInteger)
         Get
             Dim temp() As Byte = Decode.TextToByte(mTester.PadLeft(4, "0"c))
-            Dim var As UInteger = temp(0) * 256 + temp(1)
-            Return var
+            Return temp(0) * 256 + temp(1)
         End Get
         Set(ByVal Value As UInteger)
             mTester = String.Format("{0:X3}", Value)
