@@ -271,7 +271,7 @@ ReadData_Wait:
 
             ' &H78 means response pending: wait one second and read again without resending the
             ' request.
-            If mMessage.Data(4) = &H78 Then
+            If mMessage.Data(4) = CanError.Correctly_Received Then
                 Thread.Sleep(1000)
                 GoTo ReadData_Wait
             End If
@@ -316,7 +316,7 @@ ReadData:
             Next
             mBusy = False
             Return returnData
-        ElseIf mMessage.Data(4) = &H78 Then
+        ElseIf mMessage.Data(4) = CanError.Correctly_Received Then
             ' The single-frame path waits three seconds per pending reply.
             Thread.Sleep(3000)
             GoTo ReadData
@@ -705,7 +705,7 @@ ReadData_Wait:
                 mErrorCAN = buffer(4)
                 ' Treated as pending only when byte 1 is 3 and byte 4 is &H78; WaitOk then polls
                 ' for the real reply.
-                If (buffer(1) = 3) And (buffer(4) = &H78) Then
+                If (buffer(1) = 3) And (buffer(4) = CanError.Correctly_Received) Then
                     OBDstr = WaitOk()
                     GoTo ReadData_Wait
                 End If
@@ -746,7 +746,7 @@ ReadData:
             Return returndata
         Else
             mErrorCAN = buffer(4)
-            If ((buffer(1) = 3) And (buffer(4) = &H78)) Then
+            If ((buffer(1) = 3) And (buffer(4) = CanError.Correctly_Received)) Then
                 OBDstr = WaitOk()
                 GoTo ReadData
             End If
