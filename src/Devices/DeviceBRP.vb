@@ -568,6 +568,14 @@ Again:  Dim tryread As Integer = 1000
         Result = Result.Replace(">", "")
         Return Result
     End Function
+    ''' <summary>
+    ''' Reads back an ID that a setter stored as at least three hex digits, padded to the four that
+    ''' TextToByte turns into two bytes.
+    ''' </summary>
+    Private Function IdFromHex(hex As String) As UInteger
+        Dim temp() As Byte = Decode.TextToByte(hex.PadLeft(4, "0"c))
+        Return temp(0) * 256 + temp(1)
+    End Function
     Public Overrides Sub Open()
         mState = False
         OBDsrv = New TcpClient
@@ -831,8 +839,7 @@ ReadData:
     End Property
     Public Overrides Property Filter() As UInteger  ' message filter (Property/UInteger)
         Get
-            Dim temp() As Byte = Decode.TextToByte(mFilter.PadLeft(4, "0"c))
-            Return temp(0) * 256 + temp(1)
+            Return IdFromHex(mFilter)
         End Get
         Set(ByVal Value As UInteger)
             ' Stored as at least three upper-case hex digits, so 2016 becomes "7E0". The adapter
@@ -842,8 +849,7 @@ ReadData:
     End Property
     Public Overrides Property Mask() As UInteger    ' message mask (Property/UInteger)
         Get
-            Dim temp() As Byte = Decode.TextToByte(mMask.PadLeft(4, "0"c))
-            Return temp(0) * 256 + temp(1)
+            Return IdFromHex(mMask)
         End Get
         Set(ByVal Value As UInteger)
             mMask = String.Format("{0:X3}", Value)
@@ -878,8 +884,7 @@ ReadData:
     End Property
     Public Overrides Property Receiver() As UInteger ' message reciever (Property/UInteger)
         Get
-            Dim temp() As Byte = Decode.TextToByte(mReceiver.PadLeft(4, "0"c))
-            Return temp(0) * 256 + temp(1)
+            Return IdFromHex(mReceiver)
         End Get
         Set(ByVal Value As UInteger)
             mReceiver = String.Format("{0:X3}", Value)
@@ -887,8 +892,7 @@ ReadData:
     End Property
     Public Overrides Property Tester() As UInteger ' message tester (Property/UInteger)
         Get
-            Dim temp() As Byte = Decode.TextToByte(mTester.PadLeft(4, "0"c))
-            Return temp(0) * 256 + temp(1)
+            Return IdFromHex(mTester)
         End Get
         Set(ByVal Value As UInteger)
             mTester = String.Format("{0:X3}", Value)
